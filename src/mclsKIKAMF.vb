@@ -188,7 +188,7 @@ Public Class mclsKIKAMF
         strSQL = strSQL & " WHERE "
         strSQL = strSQL & "       KAISYA  = " & mintKaisya
         strSQL = strSQL & "    AND CD     = " & mintCd
-        If mudtKIKAMF(0).mintTENPO <> 0 Then
+        If mintTenpo <> 0 Then
             strSQL = strSQL & "    AND TENPO  = " & mintTenpo
         End If
         '******************************************************************************
