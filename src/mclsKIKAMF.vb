@@ -109,7 +109,7 @@ Public Class mclsKIKAMF
         End If
         ' drdMate is a class field shared with the other read methods, so it is closed here
         ' whether or not a row was read.
-        drdMate.Close()
+        If drdMate IsNot Nothing Then drdMate.Close()
         Return rtn
     End Function
     ''
@@ -164,7 +164,7 @@ Public Class mclsKIKAMF
                 End If
             End With
         End If
-        drdMate.Close()
+        If drdMate IsNot Nothing Then drdMate.Close()
         Return fncKIKAMF_get
     End Function
     Public Function fncKIKAMF_Select(ByRef intMAXCO As Integer) As Boolean
@@ -230,7 +230,7 @@ Public Class mclsKIKAMF
         '******************************************************************************
         '   後始末
         '******************************************************************************
-        drdMate.Close()                                               'リーダークローズ
+        If drdMate IsNot Nothing Then drdMate.Close()                 'リーダークローズ
 
     End Function
 
@@ -271,7 +271,7 @@ Public Class mclsKIKAMF
             fncSQL_DataTable_Index_Get = False
         End Try
         '// リーダークローズ
-        If drdMate.IsClosed = False Then drdMate.Close()
+        If drdMate IsNot Nothing AndAlso drdMate.IsClosed = False Then drdMate.Close()
 
         Return fncSQL_DataTable_Index_Get
 
@@ -454,7 +454,7 @@ Public Class mclsKIKAMF
                 End If
             End With
         End If
-        drdMate.Close()
+        If drdMate IsNot Nothing Then drdMate.Close()
         Return rtn
 
     End Function

@@ -61,6 +61,17 @@ Public Class RuleTests
     End Sub
 
     <Fact>
+    Public Sub ReadsThatFailBeforeAnyReaderReturnFalse()
+        kikamf.mcnnMate.Close()
+        Dim intMAXCO As Integer
+        Assert.False(kikamf.fncKIKAMF_Check())
+        Assert.False(kikamf.fncKIKAMF_get())
+        Assert.False(kikamf.fncKIKATR_KMF_Count())
+        Assert.False(kikamf.fncKIKAMF_Select(intMAXCO))
+        Assert.False(kikamf.fncSQL_DataTable_Index_Get(New DataTable, 10, 20))
+    End Sub
+
+    <Fact>
     Public Sub FailedWriteRollsBackTheWholeTransaction()
         Register(6, "kept")
         kikamf.mintTenpo = 5
