@@ -80,7 +80,6 @@ Public Class mclsKIKAMF
     Public Function fncKIKAMF_Check() As Boolean
 
         Dim strSQL As String = ""
-        Dim PGMID As String = mstrPGMID
         Dim rtn As Boolean = False
 
         strSQL = " SELECT "
@@ -119,7 +118,6 @@ Public Class mclsKIKAMF
     ''********************************************************************************************
     Public Function fncKIKAMF_get() As Boolean
         Dim strSQL As String = ""
-        Dim PGMID As String = mstrPGMID
         Dim rtn As Boolean = False
 
         ' True only when a row was read; only the eight selected columns of element 0 are filled,
@@ -168,7 +166,6 @@ Public Class mclsKIKAMF
         Return fncKIKAMF_get
     End Function
     Public Function fncKIKAMF_Select(ByRef intMAXCO As Integer) As Boolean
-        Dim strFUNC As String = "clsBUMON"
         ' This local reader hides the class field drdMate, so the field is untouched by this
         ' method.
         Dim drdMate As OracleDataReader = Nothing                 'リーダー
@@ -389,7 +386,6 @@ Public Class mclsKIKAMF
         Return strSQL
     End Function
     Public Function FncKIKAMF_DataTable_Get(ByRef DataTable As System.Data.DataTable, ByVal intTenpo_S As Integer, ByVal intTenpo_E As Integer, ByVal intDate_S As Integer, ByVal intDate_E As Integer, ByVal intKikaku_S As Integer, ByVal intKikaku_E As Integer, ByVal strOrder As String) As Boolean
-        Dim rtn As Boolean = True
         Dim strSQL As String = ""
         strSQL = strSQL & " SELECT "
         strSQL = strSQL & "  NVL(A.TENPO    ,0  ) AS TENPO   "
@@ -428,7 +424,6 @@ Public Class mclsKIKAMF
     Public Function fncKIKATR_KMF_Count() As Boolean
 
         Dim strSQL As String = ""
-        Dim PGMID As String = "clsKIKATR"
         Dim rtn As Boolean = False
 
         strSQL = " SELECT "
@@ -580,7 +575,6 @@ Public Class mclsKIKAMF
     Public Function fncSQL_DataTable_EXEC(ByVal strSQL As String) As Boolean
         '' (デフォルト獲得 P)
         Dim rtn As Boolean = True
-        Dim intCnt As Integer = 0
 
         Try
             '' レコードを取得する (PLUSわくわく)
@@ -613,7 +607,6 @@ Public Class mclsKIKAMF
     Public Function FncSQL_DataTable_Get(ByRef DBTable As System.Data.DataTable, ByVal strSQL As String) As Boolean
         '' (デフォルト獲得 P)
         Dim rtn As Boolean = True
-        Dim cnt As Integer = 0
 
         '******************************************************************************
         '   レコードを取得する (PLUSわくわく)
@@ -646,7 +639,6 @@ Public Class mclsKIKAMF
 
         '' (デフォルト獲得 P)
         Dim rtn As Boolean = True
-        Dim intRtn_Check As Integer = Nothing
 
         '******************************************************************************
         '   レコードを更新する (PLUSわくわく)
@@ -664,7 +656,7 @@ Public Class mclsKIKAMF
 
             ' The affected-row count is not checked, so an UPDATE or DELETE that matches no row
             ' still returns True.
-            intRtn_Check = mcmdMate.ExecuteNonQuery
+            mcmdMate.ExecuteNonQuery()
 
         Catch ex As Exception
             ' A failure rolls back the whole transaction in mtrnOracle, so statements already run
